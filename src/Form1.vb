@@ -429,6 +429,10 @@ Public Class Form1
     End Sub
 
 
+    Private Sub mnuCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCopy.Click
+        If ListBox1.SelectedItem IsNot Nothing Then Clipboard.SetText(ListBox1.SelectedItem.ToString())
+    End Sub
+
     Private Sub ContextMenuList_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ContextMenuList.Opening
     End Sub
 

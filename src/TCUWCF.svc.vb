@@ -827,7 +827,7 @@ Public Class TCUWCF
             rstdp = OpenRecordset("select * from delive_point", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
         End If
         Dim DateTrue As Integer = -1
-        If ConnectionExt.ConnnectionType(cn) = TCUConnectionType.MSAccess Then
+        If cn Is Nothing OrElse ConnectionExt.ConnnectionType(cn) = TCUConnectionType.MSAccess Then
             DateTrue = 0
         Else
             DateTrue = -1

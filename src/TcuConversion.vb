@@ -135,7 +135,7 @@ Public Class TcuConversion
             Dim imageFolder As String = ""
             ' Only Access databases get an image folder, GoodsImages, next to the .mdb file. On
             ' MSSQL, images go into the database and imageFolder stays empty.
-            If PublicVariables.GetConnectionType(TCUConnection.ConnectionString) = PublicVariables.TCUConnectionType.MDB Then
+            If PublicVariables.GetConnectionType(TCUConnection.ConnectionString) = PublicVariables.TCUConnectionType.MSAccess Then
                 imageFolder = System.IO.Path.GetDirectoryName(PathToAccessDatabase(TCUConnection.ConnectionString))
                 imageFolder = System.IO.Path.Combine(imageFolder, "GoodsImages")
                 If Not System.IO.Directory.Exists(imageFolder) Then

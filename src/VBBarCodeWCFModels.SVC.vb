@@ -28,3 +28,29 @@ Public Enum DocumentTypeEnum As Integer
     GoodsTransferNote = 1024
     TransferOrder = 2048
 End Enum
+
+''' <summary>
+''' Document kinds that the agents exchange; each is the DocumentTypeEnum value that
+''' Document.getDirection sorts by direction.
+''' </summary>
+Public Enum DocumentTypeAction As Integer
+    typSale = 1
+    typSaleReturn = 2
+    typCustomerOrder = 4
+    typCashDeposit = 8
+    typCashWithdrawal = 16
+End Enum
+
+''' <summary>
+''' Only approved documents are loaded.
+''' </summary>
+Public Enum DocumentStatusAction As Integer
+    docOK = StatusEnum.Approved
+End Enum
+
+''' <summary>
+''' The tovar_type of a goods item; TcuConversion writes 0 for goods.
+''' </summary>
+Public Enum GoodTypeAction As Integer
+    typRegularGood = 0
+End Enum
