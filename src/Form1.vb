@@ -108,6 +108,7 @@ Public Class Form1
             ' An empty relative address puts the endpoint at the base address. The other hosts
             ' pass the same base URI in absolute form, which is equivalent.
             Dim ep As ServiceEndpoint = WS.AddServiceEndpoint(GetType(IInventoryList), wHttpBinding, "")
+            ep.Behaviors.Add(New NetFrameworkDispatchBehavior())
             WS.Description.Behaviors.Add(behavior)
             WS.Description.Behaviors.Find(Of ServiceDebugBehavior)().HttpHelpPageEnabled = True
             ' WebServiceHost adds its own WebHttpBehavior only when opening, and only if the
@@ -134,6 +135,7 @@ Public Class Form1
 
             WS2 = New WebServiceHost(GetType(TCUWCF), New Uri("http://localhost:" + My.Settings.Port.ToString + "/TCU"))
             Dim ep2 As ServiceEndpoint = WS2.AddServiceEndpoint(GetType(ITCU), wHttpBinding, New Uri("http://localhost:" + My.Settings.Port.ToString + "/TCU"))
+            ep2.Behaviors.Add(New NetFrameworkDispatchBehavior())
             WS2.Description.Behaviors.Add(behavior)
             Dim webBehaviour2 As WebHttpBehavior = ep2.Behaviors.Find(Of WebHttpBehavior)()
             If webBehaviour2 Is Nothing Then
@@ -147,6 +149,7 @@ Public Class Form1
 
             WS3 = New WebServiceHost(GetType(TestConnectionWCF), New Uri("http://localhost:" + My.Settings.Port.ToString))
             Dim ep3 As ServiceEndpoint = WS3.AddServiceEndpoint(GetType(IConnection), wHttpBinding, New Uri("http://localhost:" + My.Settings.Port.ToString))
+            ep3.Behaviors.Add(New NetFrameworkDispatchBehavior())
             WS3.Description.Behaviors.Add(behavior)
             Dim webBehaviour3 As WebHttpBehavior = ep3.Behaviors.Find(Of WebHttpBehavior)()
             If webBehaviour3 Is Nothing Then
@@ -160,6 +163,7 @@ Public Class Form1
 
             WS4 = New WebServiceHost(GetType(TcuConversion), New Uri("http://localhost:" + My.Settings.Port.ToString + "/TcuConversion"))
             Dim ep4 As ServiceEndpoint = WS4.AddServiceEndpoint(GetType(IConversion), wHttpBinding, New Uri("http://localhost:" + My.Settings.Port.ToString + "/TcuConversion"))
+            ep4.Behaviors.Add(New NetFrameworkDispatchBehavior())
             WS4.Description.Behaviors.Add(behavior)
             Dim webBehaviour4 As WebHttpBehavior = ep4.Behaviors.Find(Of WebHttpBehavior)()
             If webBehaviour4 Is Nothing Then

@@ -30,6 +30,7 @@ Public Class Connection
         builder.DataSource = Parameter("Data Source")
         builder.FailIfMissing = True
         builder.DefaultTimeout = 30
+        builder.Enlist = False
         Sqlite = New SqliteConnection(builder.ConnectionString)
         Sqlite.Open()
     End Sub

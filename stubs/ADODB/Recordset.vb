@@ -73,6 +73,9 @@ Public Class Recordset
         MoveFirst()
     End Sub
 
+    ''' <summary>
+    ''' Jet's numbers are 32-bit, so SQLite's 64-bit integers read as Integer.
+    ''' </summary>
     Private Sub Query()
         _data = New RowSet
         Using command = _connection.Prepare(_source), reader = command.ExecuteReader()
@@ -80,9 +83,10 @@ Public Class Recordset
             Dim tables As New HashSet(Of String)
             For i = 0 To reader.FieldCount - 1
                 Dim info = schema.Rows(i)
-                Dim isDate = reader.GetDataTypeName(i).ToUpperInvariant().Contains("DATE")
-                _data.Columns.Add(New Column With {.Name = reader.GetName(i), .BaseName = ToText(info("BaseColumnName")),
-                                                   .Type = If(isDate, GetType(Date), reader.GetFieldType(i))})
+                Dim type = reader.GetFieldType(i)
+                If reader.GetDataTypeName(i).ToUpperInvariant().Contains("DATE") Then type = GetType(Date)
+                If type Is GetType(Long) Then type = GetType(Integer)
+                _data.Columns.Add(New Column With {.Name = reader.GetName(i), .BaseName = ToText(info("BaseColumnName")), .Type = type})
                 Dim table = ToText(info("BaseTableName"))
                 If table <> "" Then tables.Add(table)
                 If table <> "" AndAlso Not IsDBNull(info("IsKey")) AndAlso CBool(info("IsKey")) AndAlso _data.KeyIndex < 0 Then _data.KeyIndex = i
@@ -96,13 +100,18 @@ Public Class Recordset
                     ElseIf _data.Columns(i).Type Is GetType(Date) Then
                         values(i) = Date.FromOADate(reader.GetDouble(i))
                     Else
-                        values(i) = reader.GetValue(i)
+                        values(i) = Narrow(reader.GetValue(i))
                     End If
                 Next
                 _data.Rows.Add(New Row With {.Values = values})
             End While
         End Using
     End Sub
+
+    Private Shared Function Narrow(value As Object) As Object
+        If TypeOf value Is Long AndAlso CLng(value) <= Integer.MaxValue AndAlso CLng(value) >= Integer.MinValue Then Return CInt(value)
+        Return value
+    End Function
 
     Private Shared Function ToText(value As Object) As String
         Return If(IsDBNull(value), "", CStr(value))
@@ -345,7 +354,7 @@ Public Class Recordset
                         ElseIf Data.Columns(i).Type Is GetType(Date) Then
                             row.Values(i) = Date.FromOADate(reader.GetDouble(ordinal))
                         Else
-                            row.Values(i) = Coerce(reader.GetValue(ordinal), Data.Columns(i).Type)
+                            row.Values(i) = Narrow(reader.GetValue(ordinal))
                         End If
                     Next
                 End If
