@@ -73,7 +73,7 @@ Friend Module PersistXml
                                 New XAttribute(XNamespace.Xmlns + "s", S.NamespaceName), New XAttribute(XNamespace.Xmlns + "dt", DT.NamespaceName),
                                 New XAttribute(XNamespace.Xmlns + "rs", RS.NamespaceName), New XAttribute(XNamespace.Xmlns + "z", Z.NamespaceName),
                                 New XElement(S + "Schema", New XAttribute("id", "RowsetSchema"), elementType), data)
-        Using writer = Xml.XmlWriter.Create(fileName, New Xml.XmlWriterSettings With {.OmitXmlDeclaration = True, .Indent = True})
+        Using writer = Xml.XmlWriter.Create(fileName, New Xml.XmlWriterSettings With {.OmitXmlDeclaration = True, .Indent = True, .Encoding = New Text.UTF8Encoding(False)})
             root.WriteTo(writer)
         End Using
     End Sub
