@@ -11,10 +11,11 @@ Imports Mono.Data.Sqlite
 ''' </summary>
 Friend Module Harness
     Public Const Port As Integer = 18080
-    Public ReadOnly Work As String = Path.Combine(Path.GetTempPath(), "bcth-tests-" & Process.GetCurrentProcess().Id)
-    Public ReadOnly Exchange As String = Path.Combine(Work, "exchange")
-    Public ReadOnly TcuExchange As String = Path.Combine(Work, "tcu") & Path.DirectorySeparatorChar
-    Public ReadOnly Database As String = Path.Combine(Work, "tcu.db")
+    Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "bcth-tests-" & Process.GetCurrentProcess().Id)
+    ' Each test gets a folder of its own: SQLite must not meet a new file where one that the
+    ' program still holds open was deleted.
+    Public Work, Exchange, TcuExchange, Database As String
+    Private _tests As Integer
     Private ReadOnly DataFolder As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "data")
     Private _program As Form1
 
@@ -29,7 +30,11 @@ Friend Module Harness
     ''' empty exchange folders and the settings that the tests start from.
     ''' </summary>
     Function Fresh() As Form1
-        If Directory.Exists(Work) Then Directory.Delete(Work, True)
+        _tests += 1
+        Work = Path.Combine(Root, CStr(_tests))
+        Exchange = Path.Combine(Work, "exchange")
+        TcuExchange = Path.Combine(Work, "tcu") & Path.DirectorySeparatorChar
+        Database = Path.Combine(Work, "tcu.db")
         Directory.CreateDirectory(Exchange)
         Directory.CreateDirectory(TcuExchange)
         File.WriteAllBytes(Database, {})
@@ -54,6 +59,9 @@ Friend Module Harness
         End With
         PublicVariables.RstInventory = Nothing
         PublicVariables.RstToSave = Nothing
+        For Each form In Application.OpenForms.Cast(Of Form)().Where(Function(open) open IsNot _program).ToList()
+            form.Dispose()
+        Next
         If starting Then
             _program.Show()
             Pump(Function() Send("GET", "/TestConnection?Address=x").Status = 200)
@@ -163,7 +171,7 @@ Friend Module Harness
     End Function
 
     Private Function OpenDatabase() As SqliteConnection
-        Dim connection As New SqliteConnection("Data Source=" & Database)
+        Dim connection As New SqliteConnection("Data Source=" & Database & ";Enlist=False")
         connection.Open()
         Return connection
     End Function

@@ -15,10 +15,9 @@ Public Class TrayTests
 
     <Test>
     Public Sub StartOpensTheHostsAndTheTrayMenuAndStaysHidden()
-        Dim connection = Harness.GetJson(Of ConnectionParameters)("/TestConnection?Address=x")
-        Assert.That(connection.Port, [Is].EqualTo(CStr(Harness.Port)))
-        Assert.That(connection.DNSName, [Is].EqualTo(Net.Dns.GetHostName()))
-        Assert.That(Net.IPAddress.TryParse(connection.Address, Nothing), [Is].True)
+        Assert.That(Harness.GetJson(Of Integer)("/InventoryList/Count"), [Is].EqualTo(0))
+        Assert.That(Harness.GetJson(Of Integer)("/TCU/UOMCount"), [Is].EqualTo(2))
+        Assert.That(Harness.GetJson(Of Boolean)("/TcuConversion/IsBaseClear"), [Is].False)
         Assert.That(Program.NotifyIcon1.Visible, [Is].True)
         Assert.That(Program.NotifyIcon1.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Select(Function(item) item.Text),
                     [Is].EqualTo({"Registration", "Monitor", "Settings", "Exit"}))
