@@ -17,6 +17,8 @@ Friend Module Harness
     Public Work, Exchange, TcuExchange, Database As String
     Private _tests As Integer
     Private ReadOnly DataFolder As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "data")
+    ''' <summary>The Bing Maps stand-in, which tests/run builds; http_proxy points the program at it.</summary>
+    Public ReadOnly BingMaps As String = Path.GetFullPath(Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "..", "stubs", "BingMaps", "bin", "Debug", "net48", "BingMaps.exe"))
     Private _program As Form1
 
     Public ReadOnly Property Settings As BarCodeTerminalHosting.My.MySettings
@@ -68,6 +70,32 @@ Friend Module Harness
         End If
         _program.MessageList.Clear()
         Return _program
+    End Function
+
+    ''' <summary>
+    ''' Points the program at a new database that has the tables and no rows.
+    ''' </summary>
+    Sub EmptyDatabase()
+        Database = Path.Combine(Work, "empty.db")
+        File.WriteAllBytes(Database, {})
+        Execute(File.ReadAllText(Path.Combine(DataFolder, "tcu.sql")))
+        Settings.TCUConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Database
+    End Sub
+
+    ''' <summary>
+    ''' A JPEG picture of the size.
+    ''' </summary>
+    Function Picture(width As Integer, height As Integer) As Byte()
+        Using bitmap As New Drawing.Bitmap(width, height), stream As New MemoryStream()
+            bitmap.Save(stream, Drawing.Imaging.ImageFormat.Jpeg)
+            Return stream.ToArray()
+        End Using
+    End Function
+
+    Function PictureSize(base64 As String) As Drawing.Size
+        Using stream As New MemoryStream(Convert.FromBase64String(base64)), image = Drawing.Image.FromStream(stream)
+            Return image.Size
+        End Using
     End Function
 
     Sub CopyData(name As String, folder As String)

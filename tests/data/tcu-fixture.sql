@@ -13,6 +13,7 @@ insert into point (point_number, name_point, post, cli_group_number, address, te
   (31, 'Cafe B', -1, 2, 'Side street 2', '555-2', 0, 0, 0, 0, 0, 0, 0),
   (40, 'Hall', 0, 0, null, null, 0, 0, 0, 0, 0, 0, 0),
   (50, 'Cash desk', 0, 0, null, null, 0, 0, 0, 0, 0, 0, 0);
+update point set last_edit_date = julianday('now', 'localtime') - 2415018.5 where point_number = 30;
 insert into point_agent (point_number, agent_number) values (20, 10), (20, 12), (20, 13);
 insert into kat_agent (kat_number, point_number) values (1, 12);
 insert into delive_point values (1, 30, 'Main street 1'), (2, 30, 'Main street 1, back door'), (3, 40, 'Table 1'), (4, 40, 'Table 2'), (5, 31, 'Side street 2');
