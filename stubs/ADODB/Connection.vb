@@ -65,11 +65,11 @@ Public Class Connection
     End Function
 
     ''' <summary>
-    ''' Puts what Jet reads and SQLite does not into SQLite's form: #date# literals become the
-    ''' OADate numbers that dates are kept as, and SELECT TOP n becomes LIMIT n.
+    ''' Puts what Jet reads and SQLite does not into SQLite's form: #date# literals outside strings
+    ''' become the OADate numbers that dates are kept as, and SELECT TOP n becomes LIMIT n.
     ''' </summary>
     Friend Shared Function ToSqlite(sql As String) As String
-        sql = Regex.Replace(sql, "#([^#']+)#", Function(m) Date.Parse(m.Groups(1).Value, CultureInfo.InvariantCulture).ToOADate().ToString("R", CultureInfo.InvariantCulture))
+        sql = Regex.Replace(sql, "'[^']*'|#([^#']+)#", Function(m) If(m.Groups(1).Success, Date.Parse(m.Groups(1).Value, CultureInfo.InvariantCulture).ToOADate().ToString("R", CultureInfo.InvariantCulture), m.Value))
         Dim top = Regex.Match(sql, "^\s*select\s+(distinct\s+)?top\s+(\d+)\s+", RegexOptions.IgnoreCase)
         If top.Success Then
             sql = "select " & top.Groups(1).Value & sql.Substring(top.Length).TrimEnd().TrimEnd(";"c) & " limit " & top.Groups(2).Value

@@ -27,7 +27,7 @@ Public Class ConversionTests
         Harness.PostJson("/TcuConversion/PostGoodsCategoryList", "{'PartialList':[{'Id':3,'Name':'Tea'}]}")
         Harness.PostJson("/TcuConversion/PostContractorGroupList", "{'PartialList':[{'Id':4,'Name':'Shops'}]}")
         Harness.PostJson("/TcuConversion/PostContractorList", "{'PartialList':[{'Id':40,'Name':'Shop O\u0027Neil','ContractorGroupId':4}]}")
-        Harness.PostJson("/TcuConversion/PostGoodsList", "{'PartialList':[{'Id':11,'Name':'Green tea','GoodsCategoryId':3,'UOMId':1,'SKU':'GT','Price1':5,'Price2':4.5," &
+        Harness.PostJson("/TcuConversion/PostGoodsList", "{'PartialList':[{'Id':11,'Name':'Green tea #1 #2','GoodsCategoryId':3,'UOMId':1,'SKU':'GT','Price1':5,'Price2':4.5," &
                          "'Quantity':7,'PurchasePriceMiddle':3,'QuantityInPack':10,'Image1':'" & Convert.ToBase64String(picture) & "','listBarcodes':[{'Id':21,'Name':'4820000000110'}]}]}")
 
         Assert.That(Harness.Rows("select izmer_number, izmer_name from izmer").Single(), [Is].EqualTo({1, "pcs"}))
@@ -36,7 +36,7 @@ Public Class ConversionTests
         Assert.That(Harness.Rows("select name_point, cli_group_number, post from point where point_number = 40").Single(), [Is].EqualTo({"Shop O'Neil", 4, True}))
         Dim imageFile = Path.Combine(Harness.Work, "GoodsImages", "Image11.jpg")
         Assert.That(Harness.Rows("select tovar_name, kat_number, izmer_number, articul, cena_rozn_sprav, cena_rozn_sprav_dol, cena_rozn2, kol_in_pak, tovar_type, tov_picture from tovar where tovar_number = 11").Single(),
-                    [Is].EqualTo({"Green tea", 3, 1, "GT", 5.0, 2.5, 4.5, 10.0, 0, imageFile}))
+                    [Is].EqualTo({"Green tea #1 #2", 3, 1, "GT", 5.0, 2.5, 4.5, 10.0, 0, imageFile}))
         Assert.That(File.ReadAllBytes(imageFile), [Is].EqualTo(picture))
         Assert.That(Harness.Rows("select tovar_code_number, tovar_number, tovar_bar_code from tovar_code").Single(), [Is].EqualTo({21, 11, "4820000000110"}))
         Dim departments = Harness.Rows("select point_number, name_point from point where point_number <> 40 order by point_number")
