@@ -95,20 +95,20 @@ Public Class Recordset
             While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 For i = 0 To reader.FieldCount - 1
-                    If reader.IsDBNull(i) Then
-                        values(i) = DBNull.Value
-                    ElseIf _data.Columns(i).Type Is GetType(Date) Then
-                        values(i) = Date.FromOADate(reader.GetDouble(i))
-                    Else
-                        values(i) = Narrow(reader.GetValue(i))
-                    End If
+                    values(i) = ReadValue(reader, i, _data.Columns(i).Type)
                 Next
                 _data.Rows.Add(New Row With {.Values = values})
             End While
         End Using
     End Sub
 
-    Private Shared Function Narrow(value As Object) As Object
+    ''' <summary>
+    ''' Dates are kept as OADate numbers; 64-bit integers that fit read as Integer.
+    ''' </summary>
+    Private Shared Function ReadValue(reader As SqliteDataReader, ordinal As Integer, type As Type) As Object
+        If reader.IsDBNull(ordinal) Then Return DBNull.Value
+        If type Is GetType(Date) Then Return Date.FromOADate(reader.GetDouble(ordinal))
+        Dim value = reader.GetValue(ordinal)
         If TypeOf value Is Long AndAlso CLng(value) <= Integer.MaxValue AndAlso CLng(value) >= Integer.MinValue Then Return CInt(value)
         Return value
     End Function
@@ -348,14 +348,7 @@ Public Class Recordset
             Using reader = command.ExecuteReader()
                 If reader.Read() Then
                     For i = 0 To Data.Columns.Count - 1
-                        Dim ordinal = reader.GetOrdinal(Data.Columns(i).BaseName)
-                        If reader.IsDBNull(ordinal) Then
-                            row.Values(i) = DBNull.Value
-                        ElseIf Data.Columns(i).Type Is GetType(Date) Then
-                            row.Values(i) = Date.FromOADate(reader.GetDouble(ordinal))
-                        Else
-                            row.Values(i) = Narrow(reader.GetValue(ordinal))
-                        End If
+                        row.Values(i) = ReadValue(reader, reader.GetOrdinal(Data.Columns(i).BaseName), Data.Columns(i).Type)
                     Next
                 End If
             End Using
