@@ -33,17 +33,19 @@ Friend Interface IWebFault
 End Interface
 
 ''' <summary>
-''' Turns a WebFaultException into the reply: its detail in JSON with its status code.
+''' Turns a WebFaultException into the reply: its detail in JSON with its status code. Any other
+''' error, such as a body that cannot be read, answers 500 with its message: Mono's own fault for
+''' it cannot be written and would end the program.
 ''' </summary>
 Friend Class WebFaultErrorHandler
     Implements IErrorHandler
 
     Public Sub ProvideFault([error] As Exception, version As MessageVersion, ByRef fault As Message) Implements IErrorHandler.ProvideFault
         Dim webFault = TryCast([error], IWebFault)
-        If webFault Is Nothing Then Exit Sub
-        fault = Message.CreateMessage(version, Nothing, webFault.Detail, New DataContractJsonSerializer(webFault.Detail.GetType()))
+        Dim detail As Object = If(webFault Is Nothing, [error].Message, webFault.Detail)
+        fault = Message.CreateMessage(version, Nothing, detail, New DataContractJsonSerializer(detail.GetType()))
         fault.Properties.Add(WebBodyFormatMessageProperty.Name, New WebBodyFormatMessageProperty(WebContentFormat.Json))
-        Dim response As New HttpResponseMessageProperty With {.StatusCode = webFault.StatusCode}
+        Dim response As New HttpResponseMessageProperty With {.StatusCode = If(webFault Is Nothing, Net.HttpStatusCode.InternalServerError, webFault.StatusCode)}
         response.Headers(Net.HttpResponseHeader.ContentType) = "application/json; charset=utf-8"
         fault.Properties.Add(HttpResponseMessageProperty.Name, response)
     End Sub

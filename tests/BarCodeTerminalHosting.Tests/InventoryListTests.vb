@@ -57,6 +57,15 @@ Public Class InventoryListTests
     End Sub
 
     <Test>
+    Public Sub ABodyThatCannotBeReadIsRefusedAndTheNextPostIsTaken()
+        Dim refused = Harness.PostJson("/InventoryList/PostItem", "{'BarCode':'4820000000011'}")
+        Assert.That(refused.Status, [Is].EqualTo(500))
+        Assert.That(Harness.FromJson(Of String)(refused.Text), Does.Contain("'Item'"))
+        Assert.That(Harness.PostJson("/InventoryList/PostPartialList", "{'PartialList':[{'BarCode':'999','Quantity':1.5,'Price':4}]}").Status, [Is].EqualTo(200))
+        Assert.That(PublicVariables.RstToSave.RecordCount, [Is].EqualTo(1))
+    End Sub
+
+    <Test>
     Public Sub TheScannerTypesTheBarcodeAndEnterIntoTheActiveWindow()
         Dim form As New Registration()
         Dim entered = 0
