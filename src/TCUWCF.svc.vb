@@ -161,7 +161,7 @@ Public Class TCUWCF
                     .Name = rst.Fields("kat_name").Value
                     .FullPath = Nz(rst.Fields("ext_kat_name").Value, "")
                     If ThereISkatImageField AndAlso Not IsDBNull(rst.Fields("kat_image").Value) Then
-                        Dim Value As Byte() = getCategoryImage(cn, .Id)
+                        Dim Value As Byte() = If(cn Is Nothing, rst.Fields("kat_image").Value, getCategoryImage(cn, .Id))
                         If Value IsNot Nothing Then
                             If ImageWidth > 0 AndAlso ImageHeight > 0 Then
                                 .Image1 = Convert.ToBase64String(ImageValueConverter.ResizeImage(Value, ImageWidth, ImageHeight))
@@ -240,7 +240,7 @@ Public Class TCUWCF
         Try
             Return GoodCountInner(AgentId, onlyExists)
         Catch ex As System.Exception
-            ServiceListener.ExceptionRaise(ex, MethodInfo.GetCurrentMethod().Name & vbNewLine & "select count(tovar_number) as count_records from (" & getGoodSQLString(AgentId, onlyExists, "1980-01-01 00:00:00", False) & ") GoodSQLString")
+            ServiceListener.ExceptionRaise(ex, MethodInfo.GetCurrentMethod().Name)
             Return 0
         End Try
     End Function
@@ -249,7 +249,7 @@ Public Class TCUWCF
         Try
             Return GoodCountInner(AgentId, onlyExists, OnTime)
         Catch ex As System.Exception
-            ServiceListener.ExceptionRaise(ex, MethodInfo.GetCurrentMethod().Name & vbNewLine & "select count(tovar_number) as count_records from (" & getGoodSQLString(AgentId, onlyExists, OnTime, False) & ") GoodSQLString")
+            ServiceListener.ExceptionRaise(ex, MethodInfo.GetCurrentMethod().Name)
             Return 0
         End Try
     End Function

@@ -67,6 +67,13 @@ Public Class TcuTests
     End Sub
 
     <Test>
+    Public Sub AGoodCountThatFailsAnswersZeroAndTheMonitorSaysWhere()
+        Assert.That(Harness.GetJson(Of Integer)("/TCU/GoodCount?AgentId=&onlyExists=true"), [Is].EqualTo(0))
+        Assert.That(Harness.GetJson(Of Integer)("/TCU/GoodCountOnTime?AgentId=&onlyExists=true&OnTime=" & Yesterday), [Is].EqualTo(0))
+        Assert.That(Program.MessageList.Where(Function(line) line.StartsWith("Source = GoodCount")).Count(), [Is].EqualTo(2))
+    End Sub
+
+    <Test>
     Public Sub ContractorGroupsAreThoseOfTheAgentsContractors()
         Assert.That(Harness.GetJson(Of Integer)("/TCU/ContractorGroupCount?AgentId=10"), [Is].EqualTo(2))
         Assert.That(Harness.GetJson(Of Integer)("/TCU/ContractorGroupCount?AgentId=0"), [Is].EqualTo(0))

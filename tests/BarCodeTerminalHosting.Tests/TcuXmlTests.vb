@@ -31,6 +31,14 @@ Public Class TcuXmlTests
     End Sub
 
     <Test>
+    Public Sub CategoryPicturesComeFromTheAgentsFileResized()
+        Harness.Execute("update kat set kat_image = @p0 where kat_number = 1", Harness.Picture(40, 20))
+        PublicVariables.OpenRecordset("select * from kat", PublicVariables.OpenTCUConnection()).Save(Harness.TcuExchange & "kat_33.xml", ADODB.PersistFormatEnum.adPersistXML)
+        Dim categories = Harness.GetJson(Of List(Of GoodsCategory))("/TCU/GetGoodsCategoriesFullList?AgentId=33&ImageWidth=10&ImageHeight=10")
+        Assert.That(Harness.PictureSize(categories(0).Image1), [Is].EqualTo(New Drawing.Size(10, 5)))
+    End Sub
+
+    <Test>
     Public Sub GoodsComeFromTheAgentsFile()
         Assert.That(Harness.GetJson(Of Integer)("/TCU/GoodCount?AgentId=10&onlyExists=false"), [Is].EqualTo(2))
         Dim goods = Harness.GetJson(Of List(Of Good))("/TCU/GetGoodPartialList?AgentId=10&StartIndex=1&ItemCount=10&onlyExists=false")
