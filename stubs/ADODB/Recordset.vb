@@ -200,6 +200,7 @@ Public Class Recordset
     ''' </summary>
     Public WriteOnly Property AbsolutePosition As Integer
         Set(value As Integer)
+            If value < 1 Then Throw New ArgumentOutOfRangeException(NameOf(AbsolutePosition), "Arguments are of the wrong type, are out of acceptable range, or are in conflict with one another.")
             MoveFirst()
             For i = 2 To value
                 MoveNext()

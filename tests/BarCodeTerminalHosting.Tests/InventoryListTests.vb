@@ -24,9 +24,12 @@ Public Class InventoryListTests
     End Sub
 
     <Test>
-    Public Sub ReadsPastTheEndAnswerNothing()
+    Public Sub ReadsOutsideTheListAnswerNothing()
         Assert.That(Harness.Send("GET", "/InventoryList/GetItem/3").Text, [Is].EqualTo("null"))
         Assert.That(Harness.GetJson(Of List(Of InventoryItem))("/InventoryList/GetPartialList?StartIndex=3&ItemCount=5"), [Is].Empty)
+        Assert.That(Harness.Send("GET", "/InventoryList/GetItem/-1").Text, [Is].EqualTo("null"))
+        Assert.That(Program.MessageList.Any(Function(line) line.StartsWith("Source = GetItem")), [Is].True)
+        Assert.That(Harness.GetJson(Of InventoryItem)("/InventoryList/GetItem/0").Description, [Is].EqualTo("Cola 0.5"))
     End Sub
 
     <Test>
