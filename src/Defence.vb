@@ -62,7 +62,7 @@ Module Defence
         If retval = serialValue And retval <> 0 Then text_out = True
     End Function
     Public Function d_r() As Date
-        If My.Settings.DateEndPeriod = #1/1/1980# Then My.Settings.DateEndPeriod = Date.Now.Date.AddDays(30)
+        If My.Settings.DateEndPeriod = #1/1/1980# Then My.Settings.DateEndPeriod = Date.Now.Date.AddDays(30) : My.Settings.Save()
         d_r = My.Settings.DateEndPeriod
     End Function
     Public Function data_demo() As Boolean

@@ -147,11 +147,14 @@ Public Class TrayTests
     End Sub
 
     <Test>
-    Public Sub ExitClosesTheHostsAndEnds()
-        Dim driver = Process.Start(New ProcessStartInfo("mono", """" & GetType(ExitDriver).Assembly.Location & """") With {
-                                       .UseShellExecute = False, .RedirectStandardOutput = True})
-        Assert.That(driver.WaitForExit(60000), [Is].True)
-        Assert.That(driver.StandardOutput.ReadToEnd(), [Is].EqualTo("up" & vbLf))
-        Assert.That(driver.ExitCode, [Is].EqualTo(0))
+    Public Sub ExitClosesTheHostsAndEndsAndTheTrialRunsFromTheFirstStart()
+        Dim info As New ProcessStartInfo("mono", """" & GetType(ExitDriver).Assembly.Location & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        info.EnvironmentVariables("HOME") = Path.Combine(Harness.Work, "home")
+        For Each found In {"1980-01-01", Date.Today.AddDays(30).ToString("yyyy-MM-dd")}
+            Dim driver = Process.Start(info)
+            Assert.That(driver.WaitForExit(60000), [Is].True)
+            Assert.That(driver.StandardOutput.ReadToEnd(), [Is].EqualTo(found & vbLf & "up" & vbLf))
+            Assert.That(driver.ExitCode, [Is].EqualTo(0))
+        Next
     End Sub
 End Class
