@@ -79,6 +79,8 @@ Public Class TCUWCF
             End If
             Dim lst As New List(Of UOM)
             If CInt(StartIndex) >= rst.RecordCount Then
+                rst.Close()
+                If cn IsNot Nothing Then cn.Close()
                 Return lst
             End If
             rst.AbsolutePosition = CInt(StartIndex) + 1
@@ -119,6 +121,7 @@ Public Class TCUWCF
             AgentOnlySelectedCategory = Nz(pointRst.Fields("agent_only_selected_categories").Value, False)
         End If
         pointRst.Close()
+        TCUConnection.Close()
         If Not AgentOnlySelectedCategory Then
             GoodsCategorySQLString = "select kat.* from kat"
         Else
@@ -315,6 +318,7 @@ Public Class TCUWCF
         If isOrdered Then
             GoodSQLString &= " order by tovar.tovar_number"
         End If
+        TCUConnection.Close()
         Return GoodSQLString
     End Function
 
@@ -331,6 +335,8 @@ Public Class TCUWCF
         End If
         Dim lst As List(Of Good) = New List(Of Good)()
         If CInt(StartIndex) >= rst.RecordCount Then
+            rst.Close()
+            If cn IsNot Nothing Then cn.Close()
             Return lst
         End If
         Dim rcnt As Integer = rst.RecordCount
@@ -627,6 +633,8 @@ Public Class TCUWCF
             End If
             Dim lst As New List(Of ContractorGroup)
             If CInt(StartIndex) >= rst.RecordCount Then
+                rst.Close()
+                If cn IsNot Nothing Then cn.Close()
                 Return lst
             End If
             rst.AbsolutePosition = CInt(StartIndex) + 1
@@ -686,6 +694,7 @@ Public Class TCUWCF
                 ContractorSQLString &= "and(last_edit_date>=#" & stroftime & "#)"
             End If
         End If
+        TCUConnection.Close()
         Return ContractorSQLString
     End Function
 
@@ -790,11 +799,16 @@ Public Class TCUWCF
             Dim TCUConnection As Connection = OpenTCUConnection()
             Dim pointRst As Recordset
             pointRst = OpenRecordset("select * from point where point_number=" & AgentId, TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
-            If pointRst.RecordCount > 0 Then
-                Return pointRst.Fields("agent_use_routes").Value
-            Else
-                Return False
-            End If
+            Try
+                If pointRst.RecordCount > 0 Then
+                    Return pointRst.Fields("agent_use_routes").Value
+                Else
+                    Return False
+                End If
+            Finally
+                pointRst.Close()
+                TCUConnection.Close()
+            End Try
         Else
             Return False
         End If
@@ -815,6 +829,8 @@ Public Class TCUWCF
             rstc = OpenXMLRecordset(TCUPathToExchange() & "contractor_" & CInt(AgentId).ToString() & ".xml")
         End If
         If CInt(StartIndex) >= rstc.RecordCount Then
+            rstc.Close()
+            If cn IsNot Nothing Then cn.Close()
             Return contractorItemList
         End If
         rstc.AbsolutePosition = CInt(StartIndex) + 1
@@ -869,6 +885,7 @@ Public Class TCUWCF
                         rstdp.MoveNext()
                     Loop
                 End If
+                rstdp.Close()
 
                 .listDocuments = New List(Of Document)
                 If My.Settings.TCUConnectionType = 0 Then
@@ -952,6 +969,7 @@ Public Class TCUWCF
                                         Document.detail.Add(DocumentLine)
                                         rstLines.MoveNext()
                                     Loop
+                                    rstLines.Close()
                                 End If
                             End If
                         End With
@@ -959,12 +977,14 @@ Public Class TCUWCF
                         rstd.MoveNext()
                     Loop
                 End If
+                rstd.Close()
             End With
             contractorItemList.Add(contractorItem)
             rstc.MoveNext()
             j += 1
         Loop
         rstc.Close()
+        If cn IsNot Nothing Then cn.Close()
         ServiceListener.GetContractorPartialList(MethodInfo.GetCurrentMethod().Name, contractorItemList)
         Return contractorItemList
     End Function
@@ -993,11 +1013,16 @@ Public Class TCUWCF
         Dim rst As Recordset = Nothing
         Dim cn As Connection = OpenTCUConnection()
         rst = OpenRecordset(getContractorItemSqlString(ContractorId), cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
-        If rst.RecordCount > 0 Then
-            Return GetContractorItemFromRecordset(rst)
-        Else
-            Return Nothing
-        End If
+        Try
+            If rst.RecordCount > 0 Then
+                Return GetContractorItemFromRecordset(rst)
+            Else
+                Return Nothing
+            End If
+        Finally
+            rst.Close()
+            cn.Close()
+        End Try
     End Function
 
     Protected Friend Shared Function getContractorItemSqlString(Id As Integer) As String

@@ -198,6 +198,16 @@ Friend Module Harness
         Return result
     End Function
 
+    ''' <summary>
+    ''' How many files the program holds open on the test's database: each connection that it
+    ''' leaves open keeps one.
+    ''' </summary>
+    Function DatabaseHandles() As Integer
+        Using list = Process.Start(New ProcessStartInfo("ls", "-l /proc/" & Process.GetCurrentProcess().Id & "/fd") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return list.StandardOutput.ReadToEnd().Split(ChrW(10)).Count(Function(line) line.EndsWith(" " & Database))
+        End Using
+    End Function
+
     Private Function OpenDatabase() As SqliteConnection
         Dim connection As New SqliteConnection("Data Source=" & Database & ";Enlist=False")
         connection.Open()

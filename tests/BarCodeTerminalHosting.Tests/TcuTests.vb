@@ -22,6 +22,7 @@ Public Class TcuTests
         Assert.That(units.Select(Function(unit) unit.Id & " " & unit.Name), [Is].EqualTo({"2 kg"}))
         Assert.That(Harness.GetJson(Of List(Of UOM))("/TCU/GetUOMPartialList?StartIndex=2&ItemCount=5"), [Is].Empty)
         Assert.That(Program.MessageList.Last(), [Does].StartWith("Units returned: ItemCount = 1"))
+        Assert.That(Harness.DatabaseHandles(), [Is].EqualTo(0))
     End Sub
 
     <Test>
@@ -57,6 +58,8 @@ Public Class TcuTests
         Assert.That(Harness.PictureSize(goods(0).Image1), [Is].EqualTo(New Drawing.Size(256, 192)))
         Dim page = Harness.GetJson(Of List(Of Good))("/TCU/GetGoodPartialList?AgentId=10&StartIndex=2&ItemCount=5&onlyExists=false")
         Assert.That(page.Select(Function(good) good.Name), [Is].EqualTo({"Milk"}))
+        Assert.That(Harness.GetJson(Of List(Of Good))("/TCU/GetGoodPartialList?AgentId=10&StartIndex=3&ItemCount=5&onlyExists=false"), [Is].Empty)
+        Assert.That(Harness.DatabaseHandles(), [Is].EqualTo(0))
     End Sub
 
     <Test>
@@ -84,6 +87,7 @@ Public Class TcuTests
     <Test>
     Public Sub ContractorsComeWithDeliveryPointsAndTheDocumentsOfThePeriod()
         Assert.That(Harness.GetJson(Of Integer)("/TCU/ContractorCount?AgentId=10"), [Is].EqualTo(2))
+        Assert.That(Harness.DatabaseHandles(), [Is].EqualTo(0))
         Dim contractors = Harness.GetJson(Of List(Of Contractor))("/TCU/GetContractorPartialList?AgentId=10&StartIndex=0&ItemCount=10&DocumentPeriod=30&SettlementsByAgent=false")
         Assert.That(contractors.Select(Function(contractor) contractor.Name), [Is].EqualTo({"Shop A", "Cafe B"}))
         Dim shop = contractors(0)
@@ -98,6 +102,7 @@ Public Class TcuTests
         Assert.That(byAgent.Single().listDocuments.Select(Function(document) document.DocumentNumber), [Is].EqualTo({"N1"}))
         Dim item = Harness.GetJson(Of Contractor)("/TCU/GetContractorItem?ContractorId=30")
         Assert.That(item.Name & " " & item.Address, [Is].EqualTo("Shop A Main street 1"))
+        Assert.That(Harness.DatabaseHandles(), [Is].EqualTo(0))
     End Sub
 
     <Test>
