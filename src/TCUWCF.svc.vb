@@ -595,8 +595,10 @@ Public Class TCUWCF
                     rstRecipeGoodList.MoveNext()
                 Loop
             End If
+            cn.Close()
             Return goodItem
         Else
+            cn.Close()
             Return Nothing
         End If
     End Function
@@ -1467,9 +1469,9 @@ Public Class TCUWCF
             For nCnt As Integer = 1 To rstNakl_rash.Fields.Count - 1
                 rstNakl_rash.Fields(nCnt).Value = rstNakl.Fields(nCnt).Value
             Next
+            rstNakl_rash.Fields("nakl_type").Value = 0
             rstNakl_rash.Fields("doc_number").Value = GetNewDocNumber(TCUConnection, rstNakl_rash.Fields("nakl_type").Value, True, Order.PointId)
             rstNakl_rash.Fields("utv").Value = False
-            rstNakl_rash.Fields("nakl_type").Value = 0
             rstNakl_rash.Fields("osn").Value = My.Resources.CommonTranslator.AccumulatedFromOrders
             rstNakl_rash.Fields("sum_rozn").Value = 0
             rstNakl_rash.Fields("sum_dol").Value = 0
@@ -1492,12 +1494,13 @@ Public Class TCUWCF
                 rstReestr.AddNew()
                 rstReestr.Fields("tovar_number").Value = CType(rstList_rash.Fields("tovar_number").Value, Integer)
                 rstReestr.Fields("point_number").Value = CType(rstNakl_rash.Fields("point1_number").Value, Integer)
-                rstReestr.Fields("cena_rozn").Value = CType(rstList_rash.Fields("cena_rozn").Value, Integer)
-                rstReestr.Fields("cena_dol").Value = CType(rstList_rash.Fields("cena_rozn").Value, Integer) / CurrencyRateValue
+                rstReestr.Fields("cena_rozn").Value = CType(rstList_rash.Fields("cena_rozn").Value, Double)
+                rstReestr.Fields("cena_dol").Value = CType(rstList_rash.Fields("cena_rozn").Value, Double) / CurrencyRateValue
                 rstReestr.Fields("kol").Value = 0
                 rstReestr.Update()
                 rstReestr.Resync(AffectEnum.adAffectCurrent, ResyncEnum.adResyncAllValues)
                 rstList_rash.Fields("reestr_number").Value = rstReestr.Fields("reestr_number").Value
+                rstReestr.Close()
             End If
             rstList_rash.Update()
             rstList.MoveNext()
@@ -1580,8 +1583,12 @@ Public Class TCUWCF
             rstPointList.Close()
             rstOrdersRedirection.MoveNext()
         Loop
+        rstOrdersRedirection.Close()
         rstList.Close()
         rstNakl.Close()
+        rstAgent.Close()
+        rstRestaurantHall.Close()
+        TCUConnection.Close()
 
         PostCustomerOrderFromRestaurantMenu = Document_Number
     End Function
@@ -1602,7 +1609,7 @@ Public Class TCUWCF
                 With [single]
                     .Id = rst.Fields("kat_number").Value
                     .Name = rst.Fields("kat_name").Value
-                    .FullPath = rst.Fields("ext_kat_name").Value
+                    .FullPath = Nz(rst.Fields("ext_kat_name").Value, "")
                     Dim Value As Byte() = getCategoryImage(cn, .Id)
                     If Value IsNot Nothing Then
                         If ImageWidth > 0 AndAlso ImageHeight > 0 Then

@@ -163,10 +163,11 @@ Public Class TcuTests
 
     <Test>
     Public Sub TheRestaurantTabletReadsTheHallAndSendsAnOrder()
+        Harness.Execute("update kat set ext_kat_name = null where kat_number = 2")
         Dim tables = Harness.GetJson(Of List(Of RestaurantTable))("/TCU/GetRestaurantTablesList?PointId=40")
         Assert.That(tables.Select(Function(table) table.Id & " " & table.Name), [Is].EqualTo({"3 Table 1", "4 Table 2"}))
         Dim categories = Harness.GetJson(Of List(Of GoodsCategory))("/TCU/GetRestaurantGoodsCategoryList?PointId=40&ImageWidth=0&ImageHeight=0")
-        Assert.That(categories.Select(Function(category) category.Name), [Is].EqualTo({"Bread", "Drinks"}))
+        Assert.That(categories.Select(Function(category) category.Name & " " & category.FullPath), [Is].EqualTo({"Bread ", "Drinks Food/Drinks"}))
         Dim menu = Harness.GetJson(Of List(Of Good))("/TCU/GetRestaurantMenu?PointId=40&GoodsCategoryId=1&WithImages=false&ImageWidth=0&ImageHeight=0")
         Assert.That(menu.Select(Function(good) good.Name), [Is].EqualTo({"Cola"}))
         Dim item = Harness.GetJson(Of Good)("/TCU/GetRestaurantGoodsItem?GoodId=1&PointId=40&WithImages=false&ImageWidth=0&ImageHeight=0")
@@ -174,13 +175,16 @@ Public Class TcuTests
 
         Dim reply = Harness.PostJson("/TCU/PostCustomerOrderFromRestaurantMenu", "{'Order':{'AgentId':10,'PointId':40,'RestaurantTableId':3,'ContractorId':31,'DateOfApprove':'2026-12-01 13:00:00','Amount':6.2,'detail':[{'GoodId':1,'Quantity':2,'SalePrice':2.5},{'GoodId':2,'Quantity':1,'SalePrice':1.2}]}}")
         Assert.That(reply.Text, [Is].EqualTo("{""PostCustomerOrderFromRestaurantMenuResult"":4}"))
-        Dim documents = Harness.Rows("select nakl_type, point1_number, point2_number, delive_point_number, sum_rozn, osn from nakl where nakl_number >= 4 order by nakl_number")
+        Dim documents = Harness.Rows("select nakl_type, doc_number, point1_number, point2_number, delive_point_number, sum_rozn, osn from nakl where nakl_number >= 4 order by nakl_number")
         Assert.That(documents, [Is].EqualTo({
-            New Object() {18, 40, 31, 3, 6.2, "Document of a mobile agent"},
-            New Object() {0, 40, 31, 3, 6.2, "Accumulated from orders 4;"},
-            New Object() {21, 40, 20, 3, 6.2, "Transfer request for order 1 (No. 4) of Hall"},
-            New Object() {2, 20, 40, 3, 6.2, "Transfer request for order 1 (No. 4) of Hall"}}))
+            New Object() {18, "1", 40, 31, 3, 6.2, "Document of a mobile agent"},
+            New Object() {0, "1", 40, 31, 3, 6.2, "Accumulated from orders 4;"},
+            New Object() {21, "1", 40, 20, 3, 6.2, "Transfer request for order 1 (No. 4) of Hall"},
+            New Object() {2, "1", 20, 40, 3, 6.2, "Transfer request for order 1 (No. 4) of Hall"}}))
         Assert.That(Harness.Rows("select count(*) from list where nakl_number = 4").Single()(0), [Is].EqualTo(2))
+        Assert.That(Harness.Rows("select tovar_number, cena_rozn from reestr where point_number = 40 order by tovar_number"),
+                    [Is].EqualTo({New Object() {1, 2.5}, New Object() {2, 1.2}}))
+        Assert.That(Harness.DatabaseHandles(), [Is].EqualTo(0))
     End Sub
 
     <Test>
