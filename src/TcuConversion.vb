@@ -48,7 +48,8 @@ Public Class TcuConversion
         ' Only MSSQL connections get the IDENTITY_INSERT wrapper around the insert. Other
         ' connection types get the template back unchanged.
         If PublicVariables.GetConnectionType(tcuConnection.ConnectionString) = PublicVariables.TCUConnectionType.MSSQL Then
-            insertStringTemplate = "SET IDENTITY_INSERT [cli_group] ON; " & insertStringTemplate & " SET IDENTITY_INSERT [cli_group] Off;"
+            Dim tableName As String = insertStringTemplate.Split("["c, "]"c)(1)
+            insertStringTemplate = "SET IDENTITY_INSERT [" & tableName & "] ON; " & insertStringTemplate & " SET IDENTITY_INSERT [" & tableName & "] Off;"
         End If
         Return insertStringTemplate
 
@@ -67,9 +68,10 @@ Public Class TcuConversion
     ''' </summary>
     Public Sub PostContractorGroupList(ByVal PartialList As System.Collections.Generic.List(Of ContractorGroup)) Implements IConversion.PostContractorGroupList
         ' Each row is a separate Execute. If one fails, the rest of the list is skipped, rows
-        ' already inserted stay, and the error goes only to ServiceListener.
+        ' already inserted stay, and the error goes to ServiceListener and back to the caller.
+        Dim TCUConnection As ADODB.Connection = Nothing
         Try
-            Dim TCUConnection = PublicVariables.OpenTCUConnection()
+            TCUConnection = PublicVariables.OpenTCUConnection()
             ' Ids from the accounting system are written as the row numbers, so later lists can
             ' refer to them.
             Dim insertStringTemplate As String = addSetIdentity(TCUConnection, "insert into [cli_group] (cli_group_number, cli_group_name, post) values({0},'{1}',{2});")
@@ -82,15 +84,18 @@ Public Class TcuConversion
         Catch ex As Exception
 
             PublicVariables.ServiceListener.ExceptionRaise(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
-
+            Throw
+        Finally
+            If TCUConnection IsNot Nothing Then TCUConnection.Close()
         End Try
     End Sub
 
     Public Sub PostContractorList(ByVal PartialList As System.Collections.Generic.List(Of Contractor)) Implements IConversion.PostContractorList
+        Dim TCUConnection As ADODB.Connection = Nothing
         Try
 
 
-            Dim TCUConnection = PublicVariables.OpenTCUConnection()
+            TCUConnection = PublicVariables.OpenTCUConnection()
             Dim insertStringTemplate As String = addSetIdentity(TCUConnection, "insert into [point] (point_number, cli_group_number, name_point, post) values({0},{1},'{2}',{3});")
 
             For Each contractorItem As Contractor In PartialList
@@ -104,15 +109,18 @@ Public Class TcuConversion
         Catch ex As Exception
 
             PublicVariables.ServiceListener.ExceptionRaise(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
-
+            Throw
+        Finally
+            If TCUConnection IsNot Nothing Then TCUConnection.Close()
         End Try
     End Sub
 
     Public Sub PostGoodsCategoryList(ByVal PartialList As System.Collections.Generic.List(Of GoodsCategory)) Implements IConversion.PostGoodsCategoryList
+        Dim TCUConnection As ADODB.Connection = Nothing
         Try
 
 
-            Dim TCUConnection = PublicVariables.OpenTCUConnection()
+            TCUConnection = PublicVariables.OpenTCUConnection()
             Dim insertStringTemplate As String = addSetIdentity(TCUConnection, "insert into [kat] (kat_number, kat_name) values({0},'{1}');")
 
             For Each gcItem As GoodsCategory In PartialList
@@ -123,15 +131,18 @@ Public Class TcuConversion
         Catch ex As Exception
 
             PublicVariables.ServiceListener.ExceptionRaise(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
-
+            Throw
+        Finally
+            If TCUConnection IsNot Nothing Then TCUConnection.Close()
         End Try
     End Sub
 
     Public Sub PostGoodsList(ByVal PartialList As System.Collections.Generic.List(Of Good)) Implements IConversion.PostGoodsList
 
+        Dim TCUConnection As ADODB.Connection = Nothing
         Try
 
-            Dim TCUConnection As ADODB.Connection = PublicVariables.OpenTCUConnection()
+            TCUConnection = PublicVariables.OpenTCUConnection()
             Dim imageFolder As String = ""
             ' Only Access databases get an image folder, GoodsImages, next to the .mdb file. On
             ' MSSQL, images go into the database and imageFolder stays empty.
@@ -174,6 +185,7 @@ Public Class TcuConversion
                 rstPoint.Update()
                 rstPoint.Resync(ADODB.AffectEnum.adAffectCurrent, ADODB.ResyncEnum.adResyncAllValues)
                 department2 = rstPoint.Fields("point_number").Value
+                rstPoint.Close()
 
                 departmentRecordset.Fields("point1_number").Value = department1
                 departmentRecordset.Fields("point2_number").Value = department2
@@ -208,19 +220,24 @@ Public Class TcuConversion
                     WriteGoodsItemToRecordset(goodItem, TCUConnection, rst, imageFolder, departmentRecordset.Fields("nakl_number").Value, UsdRate)
                 End If
             Next
+            rst.Close()
+            departmentRecordset.Close()
 
         Catch ex As Exception
 
             PublicVariables.ServiceListener.ExceptionRaise(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
-
+            Throw
+        Finally
+            If TCUConnection IsNot Nothing Then TCUConnection.Close()
         End Try
     End Sub
 
     Public Sub PostUomList(ByVal PartialList As System.Collections.Generic.List(Of UOM)) Implements IConversion.PostUomList
+        Dim TCUConnection As ADODB.Connection = Nothing
         Try
 
 
-            Dim TCUConnection As ADODB.Connection = PublicVariables.OpenTCUConnection()
+            TCUConnection = PublicVariables.OpenTCUConnection()
             Dim insertStringTemplate As String = addSetIdentity(TCUConnection, "insert into [izmer] (izmer_number, izmer_name) values({0},'{1}');")
 
             For Each uomItem In PartialList
@@ -231,6 +248,9 @@ Public Class TcuConversion
         Catch ex As Exception
 
             PublicVariables.ServiceListener.ExceptionRaise(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
+            Throw
+        Finally
+            If TCUConnection IsNot Nothing Then TCUConnection.Close()
         End Try
     End Sub
 

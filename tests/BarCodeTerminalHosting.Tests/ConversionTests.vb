@@ -44,5 +44,17 @@ Public Class ConversionTests
         Dim opening = Harness.Rows("select nakl_number, nakl_type, doc_number, point1_number, point2_number from nakl").Single()
         Assert.That(opening.Skip(1), [Is].EqualTo({1, "1", departments(0)(0), departments(1)(0)}))
         Assert.That(Harness.Rows("select nakl_number, tovar_number, kol, cena_zak, cena_zak_dol, cena_rozn from list").Single(), [Is].EqualTo({opening(0), 11, 7.0, 3.0, 1.5, 5.0}))
+        Assert.That(Harness.DatabaseHandles(), [Is].EqualTo(0))
+    End Sub
+
+    <Test>
+    Public Sub AListWithARowThatCannotBeWrittenAnswersTheError()
+        Harness.EmptyDatabase()
+        Harness.PostJson("/TcuConversion/PostUomList", "{'PartialList':[{'Id':1,'Name':'pcs'}]}")
+        Dim reply = Harness.PostJson("/TcuConversion/PostUomList", "{'PartialList':[{'Id':2,'Name':'kg'},{'Id':1,'Name':'box'}]}")
+        Assert.That(reply.Status, [Is].EqualTo(500))
+        Assert.That(Harness.FromJson(Of String)(reply.Text), Does.Contain("izmer"))
+        Assert.That(Harness.Rows("select izmer_name from izmer order by izmer_number").Select(Function(row) row(0)), [Is].EqualTo({"pcs", "kg"}))
+        Assert.That(Harness.DatabaseHandles(), [Is].EqualTo(0))
     End Sub
 End Class
