@@ -70,8 +70,8 @@ Public Class InventoryListWCF
         Try
             RstInventory = Nothing
             RstInventoryCreate()
-            ServiceListener.Count(System.Reflection.MethodInfo.GetCurrentMethod.Name, RstInventory.RecordCount)
             If RstInventory Is Nothing Then Return 0
+            ServiceListener.Count(System.Reflection.MethodInfo.GetCurrentMethod.Name, RstInventory.RecordCount)
             Return RstInventory.RecordCount
         Catch ex As Exception
             ServiceListener.ExceptionRaise(ex, System.Reflection.MethodInfo.GetCurrentMethod.Name)
@@ -95,6 +95,7 @@ Public Class InventoryListWCF
             ServiceListener.PostItem(System.Reflection.MethodInfo.GetCurrentMethod.Name, Item)
         Catch ex As Exception
             ServiceListener.ExceptionRaise(ex, System.Reflection.MethodInfo.GetCurrentMethod.Name)
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -119,6 +120,7 @@ Public Class InventoryListWCF
             ServiceListener.PostPartialList(System.Reflection.MethodInfo.GetCurrentMethod.Name, PartialList)
         Catch ex As Exception
             ServiceListener.ExceptionRaise(ex, System.Reflection.MethodInfo.GetCurrentMethod.Name)
+            Throw
         End Try
     End Sub
     ''' <summary>

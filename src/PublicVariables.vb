@@ -17,6 +17,7 @@ Module PublicVariables
                 RstInventory.Open(File, "Provider=MSPersist;", ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdFile)
             End If
         Catch ex As Exception
+            RstInventory = Nothing
             ServiceListener.ExceptionRaise(ex, System.Reflection.MethodInfo.GetCurrentMethod.Name)
         End Try
     End Sub

@@ -37,6 +37,8 @@ Public Class InventoryListTests
         File.Delete(Path.Combine(Harness.Exchange, "InventoryListToTCD.xml"))
         Assert.That(Harness.GetJson(Of Integer)("/InventoryList/Count"), [Is].EqualTo(0))
         Assert.That(Program.MessageList.Any(Function(line) line.Contains("InventoryListToTCD.xml")), [Is].True)
+        Harness.CopyData("InventoryListToTCD.xml", Harness.Exchange)
+        Assert.That(Harness.GetJson(Of List(Of InventoryItem))("/InventoryList/GetPartialList?StartIndex=0&ItemCount=5"), [Has].Count.EqualTo(3))
     End Sub
 
     <Test>
