@@ -57,8 +57,9 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' Closing the window only hides it. Because the close is always cancelled, the form never
-        ' raises FormClosed by itself, and leaving the app goes through the Exit menu instead.
+        ' A user's close only hides the window, so leaving the app goes through the Exit menu
+        ' instead. Any other close, such as a log off or shutdown, goes on to FormClosed.
+        If e.CloseReason <> CloseReason.UserClosing Then Return
         e.Cancel = True
         Me.Hide()
     End Sub
@@ -333,8 +334,8 @@ Public Class Form1
     End Sub
 
     Private Sub MenuItemClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemExit.Click
-        ' The handler is called directly because FormClosing always cancels. Nothing is passed for
-        ' e because the handler never reads it.
+        ' The handler is called directly because FormClosing cancels a user's close. Nothing is
+        ' passed for e because the handler never reads it.
         Form1_FormClosed(sender, Nothing)
     End Sub
 

@@ -38,6 +38,10 @@ Public Class TrayTests
         Assert.That(Clipboard.GetText(), [Is].EqualTo(Program.MessageList(0)))
         Program.Close()
         Assert.That(Program.Visible, [Is].False)
+        ' A log off or shutdown is not a user's close: it is not cancelled.
+        Dim shutdown As New FormClosingEventArgs(CloseReason.WindowsShutDown, False)
+        GetType(Form).GetMethod("OnFormClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Program, {shutdown})
+        Assert.That(shutdown.Cancel, [Is].False)
     End Sub
 
     <Test>
