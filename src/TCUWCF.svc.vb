@@ -473,7 +473,7 @@ Public Class TCUWCF
             Try
                 Dim fld As Byte() = Nothing
                 If WithImages AndAlso My.Settings.TCUConnectionType = 0 Then
-                    If ImageWidth = 256 OrElse ImageHeight = 192 Then
+                    If ImageWidth = 256 AndAlso ImageHeight = 192 Then
                         fld = getGoodImage(rst.ActiveConnection, .Id, "image1_cash")
                         If fld IsNot Nothing Then
                             fld = ImageValueConverter.ResizeImageAndHorizontalCrop(fld, ImageWidth, ImageHeight)
@@ -482,7 +482,7 @@ Public Class TCUWCF
                     If fld Is Nothing Then
                         fld = getGoodImage(rst.ActiveConnection, .Id, "image1")
                         If fld IsNot Nothing Then
-                            If ImageWidth = 256 OrElse ImageHeight = 192 Then
+                            If ImageWidth = 256 AndAlso ImageHeight = 192 Then
                                 fld = ImageValueConverter.ResizeImageAndHorizontalCrop(fld, ImageWidth, ImageHeight)
                                 SaveGoodImageToDB(rst.ActiveConnection, .Id, "image1_cash", fld)
                             ElseIf ImageHeight > 0 AndAlso ImageWidth > 0 Then

@@ -83,11 +83,11 @@ Friend Module Harness
     End Sub
 
     ''' <summary>
-    ''' A JPEG picture of the size.
+    ''' A picture of the size, JPEG unless another format is given.
     ''' </summary>
-    Function Picture(width As Integer, height As Integer) As Byte()
+    Function Picture(width As Integer, height As Integer, Optional format As Drawing.Imaging.ImageFormat = Nothing) As Byte()
         Using bitmap As New Drawing.Bitmap(width, height), stream As New MemoryStream()
-            bitmap.Save(stream, Drawing.Imaging.ImageFormat.Jpeg)
+            bitmap.Save(stream, If(format, Drawing.Imaging.ImageFormat.Jpeg))
             Return stream.ToArray()
         End Using
     End Function
