@@ -38,7 +38,7 @@ Public Class ExchangeListener
     End Sub
     Public Event PostBarCodeScannerOk(ByVal Sender As String, ByVal Item As InventoryItem)
     Public Sub PostBarCodeScanner(ByVal Sender As String, ByVal Item As InventoryItem)
-        RaiseEvent PostItemOk(Sender, Item)
+        RaiseEvent PostBarCodeScannerOk(Sender, Item)
     End Sub
     Public Event ExceptionRaised(ByVal Ex As Exception, ByVal Source As String)
     ''' <summary>

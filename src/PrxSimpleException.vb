@@ -27,7 +27,7 @@ Imports System.Runtime.Serialization
             Me.Source = exception.Source
             Me.Message = exception.Message
             Me.Version = version
-            Me.ClassName = exception.TargetSite.ReflectedType.FullName
+            Me.ClassName = If(exception.TargetSite?.ReflectedType?.FullName, "")
             ' InnerMessage keeps the deeper of at most two inner levels. A chain three deep
             ' reports the second inner exception.
             If exception.InnerException IsNot Nothing Then

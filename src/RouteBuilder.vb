@@ -88,7 +88,8 @@ Public Class RouteBuilder
             Catch ex As Exception
             Finally
                 ' Detaching after the first reply means a RouteBuilder builds at most one route.
-                RemoveHandler wClient.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
+                ' Dispose may already have set wClient to Nothing.
+                If wClient IsNot Nothing Then RemoveHandler wClient.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
             End Try
         End If
     End Sub

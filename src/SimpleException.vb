@@ -13,8 +13,8 @@ Public Class SimpleException
         If Not exception Is Nothing Then
             Source = exception.Source
             Message = exception.Message
-            MethodName = exception.TargetSite.Name
-            ClassName = exception.TargetSite.ReflectedType.FullName
+            MethodName = If(exception.TargetSite?.Name, "")
+            ClassName = If(exception.TargetSite?.ReflectedType?.FullName, "")
 
             ' Only the first inner exception's message is kept. Deeper inner exceptions and
             ' stack traces are not sent.
