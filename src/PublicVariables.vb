@@ -272,9 +272,17 @@ Module PublicVariables
     Public Function CaseWhenToIIf(MyString As String) As String
         CaseWhenToIIf = MyString
         If GetConnectionType(My.Settings.TCUConnectionString) = TCUConnectionType.MSAccess Then
-            Return Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(MyString, "case when", "iif("), "then", ","), "else", ","), "end ", ") "), "end)", "))"), "end,", "),"), "{ fn DAYOFWEEK", "weekday"), "}", "")
+            ' Only whole keywords, in any case, are replaced; string literals stay as they are.
+            Return Text.RegularExpressions.Regex.Replace(MyString, "'[^']*'|\bcase when\b|\bthen\b|\belse\b|\bend\b|\{ fn DAYOFWEEK\b|}",
+                                                         Function(found) If(found.Value.StartsWith("'"), found.Value, AccessKeywords(found.Value)), Text.RegularExpressions.RegexOptions.IgnoreCase)
         End If
     End Function
+
+    ''' <summary>
+    ''' The Access forms of the keywords that CaseWhenToIIf replaces.
+    ''' </summary>
+    Private ReadOnly AccessKeywords As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+        {"case when", "iif("}, {"then", ","}, {"else", ","}, {"end", ")"}, {"{ fn DAYOFWEEK", "weekday"}, {"}", ""}}
     Public Class EmptyConnectionStringException
         Inherits Exception
         Public Sub New()
