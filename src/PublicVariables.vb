@@ -92,12 +92,13 @@ Module PublicVariables
     ''' </summary>
     Sub SetAutoRun(SetAuto As Boolean)
         Try
-            Dim rk As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
-            If SetAuto Then
-                If rk IsNot Nothing Then rk.SetValue(Application.ProductName, Application.ExecutablePath)
-            Else
-                If rk.GetValue(Application.ProductName) IsNot Nothing Then rk.DeleteValue(Application.ProductName)
-            End If
+            Using rk As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
+                If SetAuto Then
+                    If rk IsNot Nothing Then rk.SetValue(Application.ProductName, Application.ExecutablePath)
+                Else
+                    If rk.GetValue(Application.ProductName) IsNot Nothing Then rk.DeleteValue(Application.ProductName)
+                End If
+            End Using
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -108,12 +109,13 @@ Module PublicVariables
     ''' </summary>
     Function GetAutoRun() As Boolean
         Try
-            Dim rk As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
-            If rk.GetValue(Application.ProductName) IsNot Nothing Then
-                Return True
-            Else
-                Return False
-            End If
+            Using rk As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
+                If rk.GetValue(Application.ProductName) IsNot Nothing Then
+                    Return True
+                Else
+                    Return False
+                End If
+            End Using
         Catch ex As Exception
             Return False
         End Try

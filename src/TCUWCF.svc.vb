@@ -1734,9 +1734,11 @@ Public Class TCUWCF
         Dim TCUConnection As Connection = OpenTCUConnection()
         Dim rstLocations As Recordset
         rstLocations = OpenRecordset("select * from location_list where location_list_number=0", TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockOptimistic)
-        WriteLocationToRecordset(rstLocations, TCUMobileLocation)
+        TCUMobileLocation.Id = WriteLocationToRecordset(rstLocations, TCUMobileLocation)
+        rstLocations.Close()
+        TCUConnection.Close()
         ServiceListener.PostLocation(MethodInfo.GetCurrentMethod().Name, TCUMobileLocation)
-        Return 0
+        Return TCUMobileLocation.Id
     End Function
 
     Private Function WriteLocationToRecordset(rstLocations As Recordset, location As TCUMobileLocation) As Integer
