@@ -124,17 +124,10 @@ Public Class ImageValueConverter
 
             'crop it horizontally if needed
             If destWidth > Width Then
-                Dim outputImage As Image
-                Dim canvas As Graphics
                 ' An image reused as it is may have an indexed pixel format, which
                 ' Graphics.FromImage refuses, so it is then drawn onto a 32bpp bitmap instead.
-                Try
-                    outputImage = New Bitmap(Width, Height, tempImage.PixelFormat)
-                    canvas = Graphics.FromImage(outputImage)
-                Catch Ex As Exception
-                    outputImage = New Bitmap(Width, Height, PixelFormat.Format32bppRgb)
-                    canvas = Graphics.FromImage(outputImage)
-                End Try
+                Dim outputImage = New Bitmap(Width, Height, If((tempImage.PixelFormat And PixelFormat.Indexed) = 0, tempImage.PixelFormat, PixelFormat.Format32bppRgb))
+                Dim canvas As Graphics = Graphics.FromImage(outputImage)
 
                 canvas.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
                 canvas.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
