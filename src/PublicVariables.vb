@@ -285,6 +285,7 @@ Module PublicVariables
     ''' </summary>
     Private ReadOnly AccessKeywords As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
         {"case when", "iif("}, {"then", ","}, {"else", ","}, {"end", ")"}, {"{ fn DAYOFWEEK", "weekday"}, {"}", ""}}
+
     Public Class EmptyConnectionStringException
         Inherits Exception
         Public Sub New()
