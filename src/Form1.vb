@@ -180,8 +180,7 @@ Public Class Form1
 
 
         Catch ex As Exception
-            Dim MessageText As String = ex.Message
-            MsgBox(MessageText)
+            MsgBox(ex.Message)
             End
         End Try
 
@@ -304,7 +303,7 @@ Public Class Form1
             Me.ListBox1.SelectedIndex = Me.MessageList.Count - 1
         End If
     End Sub
-    Private Sub _ServiceListener_GetGetRestaurantMenuOk(ByVal Sender As String, ByVal PartialList As List(Of Good)) Handles _ServiceListener.GetRestaurantMenuOk
+    Private Sub _ServiceListener_GetRestaurantMenuOk(ByVal Sender As String, ByVal PartialList As List(Of Good)) Handles _ServiceListener.GetRestaurantMenuOk
         Me.MessageList.Add(My.Resources.CommonTranslator.GetRestaurantMenuCommandReceived + " " + My.Resources.CommonTranslator.CommandTime + " " + System.DateTime.Now())
         Me.MessageList.Add(My.Resources.CommonTranslator.GetRestaurantMenuValueReturned + " ItemCount = " & PartialList.Count & " " + My.Resources.CommonTranslator.CommandTime + " " + System.DateTime.Now())
         If (Me.MessageList.Count > 0) Then
@@ -333,13 +332,13 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub MenuItemClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemExit.Click
+    Private Sub MenuItemExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemExit.Click
         ' The handler is called directly because FormClosing cancels a user's close. Nothing is
         ' passed for e because the handler never reads it.
         Form1_FormClosed(sender, Nothing)
     End Sub
 
-    Private Sub MenuItemProperties_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemMonitor.Click
+    Private Sub MenuItemMonitor_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemMonitor.Click
         Me.Show()
     End Sub
 
