@@ -45,7 +45,7 @@ Public Class ReturnGeoTargetingFromBing
         MyBase.New()
         _Location = location
         _BingKey = bingKey
-        AddHandler wClient.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
+        AddHandler wClient.DownloadDataCompleted, AddressOf wClient_DownloadDataCompleted
     End Sub
 
     Public Sub RequestLocationInfo()
@@ -60,7 +60,7 @@ Public Class ReturnGeoTargetingFromBing
         Me.wClient.DownloadDataAsync(vUri)
     End Sub
 
-    Private Sub wClientBarcode_DownloadStringCompleted(ByVal sender As Object, ByVal e As System.Net.DownloadDataCompletedEventArgs)
+    Private Sub wClient_DownloadDataCompleted(ByVal sender As Object, ByVal e As System.Net.DownloadDataCompletedEventArgs)
         If e.Error Is Nothing Then
             Try
                 Dim serializer As New DataContractJsonSerializer(GetType(BingAddressResponse.AddressResponse))
@@ -71,7 +71,7 @@ Public Class ReturnGeoTargetingFromBing
                 ' Dispose may already have set wClient to Nothing, so it is checked before
                 ' detaching.
                 If Me.wClient IsNot Nothing Then
-                    RemoveHandler Me.wClient.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
+                    RemoveHandler Me.wClient.DownloadDataCompleted, AddressOf wClient_DownloadDataCompleted
                 End If
             End Try
         End If

@@ -34,7 +34,7 @@ Public Class RouteBuilder
         _BingKey = bingKey
         _TrajectoryPart = trajectoryPart
         Me.wClient = New WebClient
-        AddHandler wClient.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
+        AddHandler wClient.DownloadDataCompleted, AddressOf wClient_DownloadDataCompleted
     End Sub
 
     Private _TrajectoryPart As TrajectoryPart
@@ -68,7 +68,7 @@ Public Class RouteBuilder
         End If
     End Sub
 
-    Private Sub wClientBarcode_DownloadStringCompleted(ByVal sender As Object, ByVal e As System.Net.DownloadDataCompletedEventArgs)
+    Private Sub wClient_DownloadDataCompleted(ByVal sender As Object, ByVal e As System.Net.DownloadDataCompletedEventArgs)
         If e.Error Is Nothing Then
             Try
                 Dim serializer As New DataContractJsonSerializer(GetType(BingRoutingResponse.Response))
@@ -89,7 +89,7 @@ Public Class RouteBuilder
             Finally
                 ' Detaching after the first reply means a RouteBuilder builds at most one route.
                 ' Dispose may already have set wClient to Nothing.
-                If wClient IsNot Nothing Then RemoveHandler wClient.DownloadDataCompleted, AddressOf wClientBarcode_DownloadStringCompleted
+                If wClient IsNot Nothing Then RemoveHandler wClient.DownloadDataCompleted, AddressOf wClient_DownloadDataCompleted
             End Try
         End If
     End Sub
