@@ -71,7 +71,7 @@ Public Class TCUWCF
         Try
             Dim rst As Recordset = Nothing
             Dim cn As Connection = Nothing
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 cn = OpenTCUConnection()
                 rst = OpenRecordset("select * from izmer", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
             Else
@@ -143,7 +143,7 @@ Public Class TCUWCF
         Try
             Dim rst As Recordset = Nothing
             Dim cn As Connection = Nothing
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 cn = OpenTCUConnection()
                 rst = OpenRecordset(getGoodsCategorySQLString(AgentId), cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
             Else
@@ -326,7 +326,7 @@ Public Class TCUWCF
                                             Optional OnTime As String = "1980-01-01 00:00:00") As List(Of Good)
         Dim rst As Recordset = Nothing
         Dim cn As Connection = Nothing
-        If My.Settings.TCUConnectionType = 0 Then
+        If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
             cn = OpenTCUConnection()
             Dim blnOnlyExists As Boolean = onlyExists
             rst = OpenRecordset(getGoodSQLString(AgentId, blnOnlyExists, OnTime, True), cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
@@ -472,7 +472,7 @@ Public Class TCUWCF
             .MostImportantGoodsItem = rst.Fields("MostImportantGoodsItem").Value
             Try
                 Dim fld As Byte() = Nothing
-                If WithImages AndAlso My.Settings.TCUConnectionType = 0 Then
+                If WithImages AndAlso My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                     If ImageWidth = 256 AndAlso ImageHeight = 192 Then
                         fld = getGoodImage(rst.ActiveConnection, .Id, "image1_cash")
                         If fld IsNot Nothing Then
@@ -500,7 +500,7 @@ Public Class TCUWCF
             End Try
 
             .listBarcodes = New List(Of Barcode)
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 Dim rstBarCode As Recordset
                 rstBarCode = OpenRecordset("select * from tovar_code where (tovar_number=" & .Id & ")and(closed=0)and(chk_disable=0)", TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
                 Do Until rstBarCode.EOF
@@ -552,7 +552,7 @@ Public Class TCUWCF
         Try
             Dim rst As Recordset = Nothing
             Dim cn As Connection = Nothing
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 cn = OpenTCUConnection()
                 rst = OpenRecordset(getRestaurantMenuSqlString(PointId, GoodsCategoryId) & " order by t_name", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
             Else
@@ -627,7 +627,7 @@ Public Class TCUWCF
         Try
             Dim rst As Recordset = Nothing
             Dim cn As Connection = Nothing
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 cn = OpenTCUConnection()
                 rst = OpenRecordset("select cli_group_number, cli_group_name from (" & getContractorSQLString(AgentId, CanUseRoutes(AgentId), "1980-01-01 00:00:00") & ") ContractorGroupSQLString group by cli_group_number, cli_group_name ", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
             Else
@@ -797,7 +797,7 @@ Public Class TCUWCF
     End Function
 
     Private Function CanUseRoutes(AgentId As Integer) As Boolean
-        If My.Settings.TCUConnectionType = 0 Then       '0 - ms access, 1 - ms sql
+        If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
             Dim TCUConnection As Connection = OpenTCUConnection()
             Dim pointRst As Recordset
             pointRst = OpenRecordset("select * from point where point_number=" & AgentId, TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
@@ -824,7 +824,7 @@ Public Class TCUWCF
         End If
         Dim rstc As Recordset = Nothing
         Dim cn As Connection = Nothing
-        If My.Settings.TCUConnectionType = 0 Then
+        If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
             cn = OpenTCUConnection()
             rstc = OpenRecordset(getContractorSQLString(AgentId, CanUseRoutes(AgentId), OnTime), cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
         Else
@@ -841,7 +841,7 @@ Public Class TCUWCF
         Dim j As Integer = 0
 
         Dim rstdp As Recordset = Nothing
-        If My.Settings.TCUConnectionType = 0 Then
+        If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
             rstdp = OpenRecordset("select * from delive_point", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
         End If
         Dim DateTrue As Integer = -1
@@ -858,7 +858,7 @@ Public Class TCUWCF
             AgentString = "and(agent_number=" & AgentId & ")"
         End If
         Dim rstd As Recordset = Nothing
-        If My.Settings.TCUConnectionType = 0 Then
+        If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
             rstd = OpenRecordset("select * from nakl where (date_utv>= " & Str(dateFROM) & ")and(date_utv<= " & Str(dateTo) & ")and(utv<>0)" & AgentString & "and((nakl_type=0)or(nakl_type=1)or(nakl_type=7)or(nakl_type=8)or(nakl_type=16))", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
             Try
                 Dim dummy As Integer = rstd.RecordCount
@@ -870,7 +870,7 @@ Public Class TCUWCF
         Do While Not rstc.EOF And j < i
             Dim contractorItem As Contractor = GetContractorItemFromRecordset(rstc)
             With contractorItem
-                If My.Settings.TCUConnectionType = 0 Then
+                If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                     rstdp = OpenRecordset("select * from delive_point where point_number=" & .Id, cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
                 Else
                     rstdp = OpenXMLRecordset(TCUPathToExchange() & "delive_point_" & CInt(AgentId).ToString() & ".xml")
@@ -890,7 +890,7 @@ Public Class TCUWCF
                 rstdp.Close()
 
                 .listDocuments = New List(Of Document)
-                If My.Settings.TCUConnectionType = 0 Then
+                If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                     rstd = OpenRecordset("select * from nakl where (date_utv>= " & Str(dateFROM) & ")and(date_utv<= " & Str(dateTo) & ")and(point2_number=" & .Id & ")and(utv<>0)" & AgentString & "and((nakl_type=0)or(nakl_type=1)or(nakl_type=7)or(nakl_type=8)or(nakl_type=16)or(nakl_type=18))", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
                 Else
                     rstd = OpenXMLRecordset(TCUPathToExchange() & "nakl_vzr_" & CInt(AgentId).ToString() & ".xml")
@@ -947,7 +947,7 @@ Public Class TCUWCF
                             .TopDocumentId = Nz(rstd.Fields("bundle_nakl_number").Value, 0)
                             .detail = New List(Of DocumentDetail)
                             If CBool(LoadDocumentBody) Then
-                                If My.Settings.TCUConnectionType = 0 AndAlso (.DocumentType = DocumentTypeAction.typCustomerOrder Or .DocumentType = DocumentTypeAction.typSale Or .DocumentType = DocumentTypeAction.typSaleReturn) Then
+                                If My.Settings.TCUConnectionType = TCUExchangeType.Database AndAlso (.DocumentType = DocumentTypeAction.typCustomerOrder Or .DocumentType = DocumentTypeAction.typSale Or .DocumentType = DocumentTypeAction.typSaleReturn) Then
                                     Dim rstLines As Recordset
                                     rstLines = OpenRecordset("select * from list where nakl_number=" & Document.Id, cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
                                     Do Until rstLines.EOF
@@ -1047,7 +1047,7 @@ Public Class TCUWCF
 
     Public Sub PostDocumentList(ByVal PartialList As System.Collections.Generic.List(Of Document)) Implements ITCU.PostDocumentList
         Try
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 Dim TCUConnection As Connection = OpenTCUConnection()
                 Dim rstNakl As Recordset
                 Dim rstList As Recordset
@@ -1763,7 +1763,7 @@ Public Class TCUWCF
 
     Public Sub PostLocationList(PartialList As List(Of TCUMobileLocation)) Implements ITCU.PostLocationList
         Try
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 Dim CurrentDateTime As DateTime = DateTime.Now
                 If My.Settings.GpsStartTime <> 0.0 OrElse My.Settings.GpsEndTime <> 0.0 Then
                     Dim CurrentTime = CurrentDateTime.TimeOfDay
@@ -1830,7 +1830,7 @@ finished:
 
     Private Sub RouteDataCompleted(sender As RouteBuilder, trajectoryPart As TrajectoryPart)
         Try
-            If My.Settings.TCUConnectionType = 0 Then
+            If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 Dim TCUConnection As Connection = OpenTCUConnection()
                 Dim StartAndEndLocation As TCUMobileLocation = trajectoryPart.EndPoint
                 Dim rstLocations As Recordset
