@@ -235,8 +235,7 @@ Public Class TCUWCF
 #Region "Good"
 
     Private Function GoodCountInner(ByVal AgentId As String, ByVal onlyExists As String, Optional OnTime As String = "1980-01-01 00:00:00") As Integer
-        Dim blnOnlyExists As Boolean = onlyExists
-        Return GetCount("(" & getGoodSQLString(AgentId, blnOnlyExists, OnTime, False) & ") GoodSQLString", "tovar_number", AgentId, "tovar")
+        Return GetCount("(" & getGoodSQLString(AgentId, onlyExists, OnTime, False) & ") GoodSQLString", "tovar_number", AgentId, "tovar")
     End Function
 
     Public Function GoodCount(ByVal AgentId As String, ByVal onlyExists As String) As Integer Implements ITCU.GoodCount
@@ -328,8 +327,7 @@ Public Class TCUWCF
         Dim cn As Connection = Nothing
         If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
             cn = OpenTCUConnection()
-            Dim blnOnlyExists As Boolean = onlyExists
-            rst = OpenRecordset(getGoodSQLString(AgentId, blnOnlyExists, OnTime, True), cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
+            rst = OpenRecordset(getGoodSQLString(AgentId, onlyExists, OnTime, True), cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
         Else
             rst = OpenXMLRecordset(TCUPathToExchange() & "tovar_" & CInt(AgentId).ToString() & ".xml")
         End If
@@ -1263,11 +1261,11 @@ Public Class TCUWCF
                 Next
 
             Else
-                Dim sngAgentId As Integer = 0
+                Dim intAgentId As Integer = 0
                 If PartialList.Count > 0 Then
-                    sngAgentId = PartialList(0).AgentId
+                    intAgentId = PartialList(0).AgentId
                 End If
-                SaveCollection(PartialList, TCUPathToExchange() & "Documents_" & sngAgentId.ToString() & ".xml")
+                SaveCollection(PartialList, TCUPathToExchange() & "Documents_" & intAgentId.ToString() & ".xml")
             End If
             ServiceListener.PostDocumentList(MethodInfo.GetCurrentMethod().Name, PartialList)
         Catch ex As System.Exception
@@ -1282,24 +1280,24 @@ Public Class TCUWCF
 
     Public Shared Function SumNakl(ByVal TCUConnection As Connection, ByVal nakl_number As Integer, ByVal opt_rozn As Boolean, ByVal r_dol As Boolean, ByVal no_tara As Boolean) As Double
         Dim rst As Recordset, rst1 As Recordset
-        Dim str As String = "", s As Byte
+        Dim SumExpression As String = "", s As Byte
         s = Math.Abs(-CType(opt_rozn, Integer) * 2 + -CType(r_dol, Integer))
         Select Case s
             Case 0
-                str = "[cena_zak]"
+                SumExpression = "[cena_zak]"
             Case 1
-                str = "[cena_zak_dol]"
+                SumExpression = "[cena_zak_dol]"
             Case 2
-                str = "[cena_rozn]"
+                SumExpression = "[cena_rozn]"
             Case 3
-                str = "[cena_dol]"
+                SumExpression = "[cena_dol]"
         End Select
-        str = str & "*[kol]"
-        Dim str1 As String
+        SumExpression = SumExpression & "*[kol]"
+        Dim TareCondition As String
         If no_tara Then
-            str1 = "and(tara=0)"
+            TareCondition = "and(tara=0)"
         Else
-            str1 = ""
+            TareCondition = ""
         End If
 
 
@@ -1319,7 +1317,7 @@ Public Class TCUWCF
         End If
         rst1.Close()
 
-        rst = OpenRecordset("select sum(" & str & ") as sum_nakl from list where (nakl_number=" & nakl_number & ")" & str1, TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
+        rst = OpenRecordset("select sum(" & SumExpression & ") as sum_nakl from list where (nakl_number=" & nakl_number & ")" & TareCondition, TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
         If rst.EOF Then
             rst.Close()
             Exit Function
@@ -1528,7 +1526,7 @@ Public Class TCUWCF
                 For nCnt As Integer = 1 To rstNakl.Fields.Count - 1
                     rstPointNakl_rash.Fields(nCnt).Value = rstNakl.Fields(nCnt).Value
                 Next
-                rstPointNakl_rash.Fields("point1_number").Value = CType(Order.PointId, Integer)
+                rstPointNakl_rash.Fields("point1_number").Value = Order.PointId
                 rstPointNakl_rash.Fields("point2_number").Value = CType(rstOrdersRedirection.Fields("point_number").Value, Integer)
                 rstPointNakl_rash.Fields("nakl_type").Value = 21
                 rstPointNakl_rash.Fields("doc_number").Value = GetNewDocNumber(TCUConnection, rstPointNakl_rash.Fields("nakl_type").Value, True, Order.PointId)
@@ -1743,7 +1741,7 @@ Public Class TCUWCF
 
     Private Function WriteLocationToRecordset(rstLocations As Recordset, location As TCUMobileLocation) As Integer
         rstLocations.AddNew()
-        With CType(rstLocations, ADODB._Recordset)
+        With rstLocations
             .Fields("longitude").Value = location.Longitude
             .Fields("latitude").Value = location.Latitude
             .Fields("agent_number").Value = location.AgentId
@@ -1832,14 +1830,14 @@ finished:
         Try
             If My.Settings.TCUConnectionType = TCUExchangeType.Database Then
                 Dim TCUConnection As Connection = OpenTCUConnection()
-                Dim StartAndEndLocation As TCUMobileLocation = trajectoryPart.EndPoint
+                Dim EndLocation As TCUMobileLocation = trajectoryPart.EndPoint
                 Dim rstLocations As Recordset
-                rstLocations = OpenRecordset("select * from location_list where location_list_number=" & StartAndEndLocation.Id, TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockOptimistic)
+                rstLocations = OpenRecordset("select * from location_list where location_list_number=" & EndLocation.Id, TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockOptimistic)
                 If rstLocations.RecordCount > 0 Then
                     rstLocations.Fields("correction_service").Value = "Bing"
-                    rstLocations.Fields("near_address_longitude").Value = StartAndEndLocation.NearLongitude
-                    rstLocations.Fields("near_address_latitude").Value = StartAndEndLocation.NearLatitude
-                    rstLocations.Fields("near_address").Value = StartAndEndLocation.NearAddress
+                    rstLocations.Fields("near_address_longitude").Value = EndLocation.NearLongitude
+                    rstLocations.Fields("near_address_latitude").Value = EndLocation.NearLatitude
+                    rstLocations.Fields("near_address").Value = EndLocation.NearAddress
                     rstLocations.Fields("LastModified").Value = Date.UtcNow
                     rstLocations.Update()
                 End If
