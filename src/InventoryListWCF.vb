@@ -132,7 +132,7 @@ Public Class InventoryListWCF
                 If RstToSave Is Nothing Then Return False
                 Dim FileName As String = PathToExchange() + "\InventoryListFromTCD.xml"
                 If System.IO.File.Exists(FileName) Then System.IO.File.Delete(FileName)
-                CType(RstToSave, ADODB._Recordset).Save(FileName, ADODB.PersistFormatEnum.adPersistXML)
+                RstToSave.Save(FileName, ADODB.PersistFormatEnum.adPersistXML)
                 ServiceListener.Save(System.Reflection.MethodInfo.GetCurrentMethod.Name)
             Else
                 'Функция не доступна

@@ -13,8 +13,6 @@ Public Interface _Recordset
     Sub AddNew()
     Sub Update()
     Sub Close()
-    Sub Resync(AffectRecords As AffectEnum, ResyncValues As ResyncEnum)
-    Sub Save(Destination As String, PersistFormat As PersistFormatEnum)
 End Interface
 
 Friend Class Column
@@ -341,7 +339,7 @@ Public Class Recordset
     ''' <summary>
     ''' Reads the current row again from its table.
     ''' </summary>
-    Public Sub Resync(AffectRecords As AffectEnum, ResyncValues As ResyncEnum) Implements _Recordset.Resync
+    Public Sub Resync(AffectRecords As AffectEnum, ResyncValues As ResyncEnum)
         Dim row = Current
         Using command = _connection.Sqlite.CreateCommand()
             command.CommandText = "select * from [" & WriteTable() & "]" & KeyCondition()
@@ -364,7 +362,7 @@ Public Class Recordset
         MoveFirst()
     End Sub
 
-    Public Sub Save(Destination As String, PersistFormat As PersistFormatEnum) Implements _Recordset.Save
+    Public Sub Save(Destination As String, PersistFormat As PersistFormatEnum)
         PersistXml.Write(Destination, Data.Columns, Data.Rows.Where(AddressOf Visible))
     End Sub
 
