@@ -162,8 +162,7 @@ Module PublicVariables
         MyRst.CursorType = CursorType
         MyRst.CursorLocation = CursorLocation
         MyRst.LockType = LockType
-        Dim MySql As String = CaseWhenToIIf(SqlStr)
-        MyRst.Open(MySql, MyConnection)
+        MyRst.Open(CaseWhenToIIf(SqlStr), MyConnection)
         Return MyRst
     End Function
 

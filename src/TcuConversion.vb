@@ -77,8 +77,7 @@ Public Class TcuConversion
             Dim insertStringTemplate As String = addSetIdentity(TCUConnection, "insert into [cli_group] (cli_group_number, cli_group_name, post) values({0},'{1}',{2});")
 
             For Each group As ContractorGroup In PartialList
-                Dim str As String = String.Format(insertStringTemplate, group.Id.ToString, SqlText(group.Name), "1")
-                TCUConnection.Execute(str)
+                TCUConnection.Execute(String.Format(insertStringTemplate, group.Id.ToString, SqlText(group.Name), "1"))
             Next
 
         Catch ex As Exception
@@ -102,8 +101,7 @@ Public Class TcuConversion
 
                 ' ContractorGroupId is inserted as a number. It must match a cli_group_number
                 ' posted earlier.
-                Dim str As String = String.Format(insertStringTemplate, contractorItem.Id.ToString, contractorItem.ContractorGroupId, SqlText(contractorItem.Name), "1")
-                TCUConnection.Execute(str)
+                TCUConnection.Execute(String.Format(insertStringTemplate, contractorItem.Id.ToString, contractorItem.ContractorGroupId, SqlText(contractorItem.Name), "1"))
             Next
 
         Catch ex As Exception
@@ -124,8 +122,7 @@ Public Class TcuConversion
             Dim insertStringTemplate As String = addSetIdentity(TCUConnection, "insert into [kat] (kat_number, kat_name) values({0},'{1}');")
 
             For Each gcItem As GoodsCategory In PartialList
-                Dim str As String = String.Format(insertStringTemplate, gcItem.Id.ToString, SqlText(gcItem.Name))
-                TCUConnection.Execute(str)
+                TCUConnection.Execute(String.Format(insertStringTemplate, gcItem.Id.ToString, SqlText(gcItem.Name)))
             Next
 
         Catch ex As Exception
@@ -204,8 +201,7 @@ Public Class TcuConversion
             ' First pass: the insert creates each row with its id. The second pass then fills the
             ' remaining columns through the recordset.
             For Each item As Good In PartialList
-                Dim str As String = String.Format(insertStringTemplate, item.Id.ToString, SqlText(item.Name), item.GoodsCategoryId, item.UOMId)
-                TCUConnection.Execute(str)
+                TCUConnection.Execute(String.Format(insertStringTemplate, item.Id.ToString, SqlText(item.Name), item.GoodsCategoryId, item.UOMId))
             Next
 
             Dim rst As ADODB.Recordset
@@ -241,8 +237,7 @@ Public Class TcuConversion
             Dim insertStringTemplate As String = addSetIdentity(TCUConnection, "insert into [izmer] (izmer_number, izmer_name) values({0},'{1}');")
 
             For Each uomItem In PartialList
-                Dim str As String = String.Format(insertStringTemplate, uomItem.Id.ToString, SqlText(uomItem.Name))
-                TCUConnection.Execute(str)
+                TCUConnection.Execute(String.Format(insertStringTemplate, uomItem.Id.ToString, SqlText(uomItem.Name)))
             Next
 
         Catch ex As Exception
@@ -307,8 +302,7 @@ Public Class TcuConversion
             End If
 
             For Each bc As Barcode In .listBarcodes
-                Dim str As String = String.Format(addSetIdentity(tcuConnection, "insert into [tovar_code] (tovar_code_number, tovar_number, tovar_bar_code) values({0},{1},'{2}');"), bc.Id.ToString, item.Id.ToString, SqlText(bc.Name))
-                tcuConnection.Execute(str)
+                tcuConnection.Execute(String.Format(addSetIdentity(tcuConnection, "insert into [tovar_code] (tovar_code_number, tovar_number, tovar_bar_code) values({0},{1},'{2}');"), bc.Id.ToString, item.Id.ToString, SqlText(bc.Name)))
             Next
 
             ' A stock line is added to the opening document only for a positive quantity. Zero or
