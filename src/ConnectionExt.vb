@@ -1,5 +1,5 @@
 Public Module ConnectionExt
-    Function ConnnectionType(MyConnection As ADODB.Connection) As ConnectionTypeEnum
+    Function ConnectionType(MyConnection As ADODB.Connection) As ConnectionTypeEnum
         If MyConnection.Provider = "Microsoft.Jet.OLEDB.4.0" Then
             Return ConnectionTypeEnum.Access
         Else

@@ -298,7 +298,7 @@ Public Class TCUWCF
             If Not String.IsNullOrEmpty(WhereStr) Then
                 WhereStr &= "and"
             End If
-            If ConnectionExt.ConnnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
+            If ConnectionExt.ConnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
                 WhereStr &= String.Format("((tovar.last_edit_date>=convert(datetime, '{0}',20)) or (reestr_last_edit_date>=convert(datetime, '{0}',20)))", OnTime.Replace("'", "''"))
             Else
                 Dim dt As DateTime = CType(OnTime, Date)
@@ -392,7 +392,7 @@ Public Class TCUWCF
     Private Function getGoodImage(ByVal TCUConnection As Connection, ByVal Id As Integer, ByVal FieldName As String) As Byte()
         Dim retVal As Byte() = Nothing
         Try
-            If ConnectionExt.ConnnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
+            If ConnectionExt.ConnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
                 Dim rst As Recordset
                 rst = OpenRecordset(String.Format("select tovar_number, {0} from tovar where tovar_number={1}", FieldName, Id.ToString()), TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
                 If (rst.RecordCount > 0) Then
@@ -683,7 +683,7 @@ Public Class TCUWCF
         End If
         '/* Will add datetime condition for incremental download */
         If Not OnTime.Equals("1980-01-01 00:00:00", StringComparison.OrdinalIgnoreCase) Then
-            If ConnectionExt.ConnnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
+            If ConnectionExt.ConnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
                 ContractorSQLString &= "and(last_edit_date>= convert(datetime, '" & OnTime.Replace("'", "''") & "',20))"
             Else
                 Dim dt As DateTime = CType(OnTime, Date)
@@ -843,7 +843,7 @@ Public Class TCUWCF
             rstdp = OpenRecordset("select * from delive_point", cn, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockReadOnly)
         End If
         Dim DateTrue As Integer = -1
-        If cn Is Nothing OrElse ConnectionExt.ConnnectionType(cn) = TCUConnectionType.MSAccess Then
+        If cn Is Nothing OrElse ConnectionExt.ConnectionType(cn) = TCUConnectionType.MSAccess Then
             DateTrue = 0
         Else
             DateTrue = -1
@@ -1779,7 +1779,7 @@ Public Class TCUWCF
                 rstLocations = OpenRecordset("select * from location_list where location_list_number=0", TCUConnection, CursorTypeEnum.adOpenStatic, CursorLocationEnum.adUseClient, LockTypeEnum.adLockOptimistic)
                 For Each location As TCUMobileLocation In PartialList
                     Dim strsql As String = ""
-                    If ConnectionExt.ConnnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
+                    If ConnectionExt.ConnectionType(TCUConnection) = ConnectionTypeEnum.SqlServer Then
                         Dim StartDateTime As String = Format(CDate(location.DeviceTime), "yyyy-MM-dd HH:mm:ss")
                         strsql = "select * from location_list " & _
                                  "where (agent_number=" & location.AgentId & ")and(device_time<'" & StartDateTime & "') order by device_time desc, location_list_number"
