@@ -57,9 +57,9 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' A user's close only hides the window, so leaving the app goes through the Exit menu
-        ' instead. Any other close, such as a log off or shutdown, goes on to FormClosed.
-        If e.CloseReason <> CloseReason.UserClosing Then Return
+        ' Closing the window only hides it, so leaving the app goes through the Exit menu
+        ' instead. Only a log off or shutdown goes on to FormClosed.
+        If e.CloseReason = CloseReason.WindowsShutDown Then Return
         e.Cancel = True
         Me.Hide()
     End Sub

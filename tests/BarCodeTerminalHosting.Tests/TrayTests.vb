@@ -38,10 +38,14 @@ Public Class TrayTests
         Assert.That(Clipboard.GetText(), [Is].EqualTo(Program.MessageList(0)))
         Program.Close()
         Assert.That(Program.Visible, [Is].False)
-        ' A log off or shutdown is not a user's close: it is not cancelled.
+        ' A log off or shutdown is not cancelled; a close from Application.Exit is.
+        Dim onFormClosing = GetType(Form).GetMethod("OnFormClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Dim shutdown As New FormClosingEventArgs(CloseReason.WindowsShutDown, False)
-        GetType(Form).GetMethod("OnFormClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Program, {shutdown})
+        onFormClosing.Invoke(Program, {shutdown})
         Assert.That(shutdown.Cancel, [Is].False)
+        Dim exitCall As New FormClosingEventArgs(CloseReason.ApplicationExitCall, False)
+        onFormClosing.Invoke(Program, {exitCall})
+        Assert.That(exitCall.Cancel, [Is].True)
     End Sub
 
     <Test>
